@@ -115,7 +115,7 @@ Module modButton
 			Select Case TargetType
 				' Only these types check the band code against the destination before the main CPU
 				' is written.
-				Case B03R_TYPE1, B03R_TYPE3, B03R_TYPE4, B03R_TYPE5, B03R_TYPE6, B03R_TYPE9, B03R_TYPE10, B03R_TYPE13, B03R_TYPE14
+				Case TARGET_CYRAVAN_B01, TARGET_CYRAVAN_P01, TARGET_DWM_01, TARGET_CYRAVAN_B01_E, TARGET_CYRAVAN_P01_E, TARGET_CYRAVAN_B01N, TARGET_DWM_02N, TARGET_DWM_03N, TARGET_CYRAVAN_B03R
 					If Check_BandcodeAndDestination(TargetType) = False Then
 						TmpErrorNo = 102
 						GoTo ErrorHandler
@@ -129,7 +129,7 @@ Module modButton
                 Select Case TargetType
                     ' Only these types carry an FPGA image; the rest go straight to the secondary
                     ' CPU.
-                    Case B03R_TYPE1, B03R_TYPE2, B03R_TYPE3, B03R_TYPE9, B03R_TYPE10, B03R_TYPE13, B03R_TYPE14
+                    Case TARGET_CYRAVAN_B01, TARGET_DWR_S01D, TARGET_CYRAVAN_P01, TARGET_CYRAVAN_B01N, TARGET_DWM_02N, TARGET_DWM_03N, TARGET_CYRAVAN_B03R
                         If SubWriteFPGA(TargetType, TmpErrorNo) = False Then
                             TmpErrorNo = 102
                             GoTo ErrorHandler
@@ -152,26 +152,26 @@ Module modButton
                     Select Case TargetType
 
                         'IF-B03R_Updater for User Ver.1.1.1.0
-                        Case B03R_TYPE1
-                            SubMsg(ID_MSG110, "")
-                        Case B03R_TYPE2
-                            SubMsg(ID_MSG111, "")
-                        Case B03R_TYPE3
-                            SubMsg(ID_MSG112, "")
-                        Case B03R_TYPE4
-                            SubMsg(ID_MSG113, "")
-                        Case B03R_TYPE5
-                            SubMsg(ID_MSG114, "")
-                        Case B03R_TYPE6
-                            SubMsg(ID_MSG115, "")
-                        Case B03R_TYPE9
-                            SubMsg(ID_MSG120, "")
-                        Case B03R_TYPE10
-                            SubMsg(ID_MSG121, "")
-                        Case B03R_TYPE13
-                            SubMsg(ID_MSG124, "")
-                        Case B03R_TYPE14
-                            SubMsg(ID_MSG125, "")
+                        Case TARGET_CYRAVAN_B01
+                            SubMsg(MSG_COMPLETE_CYRAVAN_B01, "")
+                        Case TARGET_DWR_S01D
+                            SubMsg(MSG_COMPLETE_DWR_S01D, "")
+                        Case TARGET_CYRAVAN_P01
+                            SubMsg(MSG_COMPLETE_CYRAVAN_P01, "")
+                        Case TARGET_DWM_01
+                            SubMsg(MSG_COMPLETE_DWM_01, "")
+                        Case TARGET_CYRAVAN_B01_E
+                            SubMsg(MSG_COMPLETE_CYRAVAN_B01_E, "")
+                        Case TARGET_CYRAVAN_P01_E
+                            SubMsg(MSG_COMPLETE_CYRAVAN_P01_E, "")
+                        Case TARGET_CYRAVAN_B01N
+                            SubMsg(MSG_COMPLETE_CYRAVAN_B01N, "")
+                        Case TARGET_DWM_02N
+                            SubMsg(MSG_COMPLETE_DWM_02N, "")
+                        Case TARGET_DWM_03N
+                            SubMsg(MSG_COMPLETE_DWM_03N, "")
+                        Case TARGET_CYRAVAN_B03R
+                            SubMsg(MSG_COMPLETE_CYRAVAN_B03R, "")
 
                         ' Any other type finishes with no message.
                         Case Else
