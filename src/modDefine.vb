@@ -225,6 +225,12 @@ Module modDefine
 
     Public Const TYPE_MAIN_CPU As Integer = 0
     Public Const TYPE_RM_CPU As Integer = 1
+    Public Const TYPE_FPGA As Integer = 2
+
+    'Firmware images, embedded resources
+    Public Const RES_MAIN_CPU As String = "MainCPU.bin"
+    Public Const RES_FPGA As String = "FPGA.bin"
+    Public Const RES_RM_CPU As String = "RmCPU.bin"
 
     Public Const STR_CE3338 As String = "CE3338"
     Public Const STR_CE4248 As String = "CE4248"
@@ -325,12 +331,16 @@ Module modDefine
     Public Const CMD_WRITE_MAIN_EEPROM_PAGE As Byte = &H8
     Public Const CMD_TX_READ_EEPROM_PAGE As Byte = &H9
     Public Const CMD_RX1_READ_EEPROM_PAGE As Byte = &H1D
+    Public Const CMD_WRITE_FLASH_PAGE As Byte = &HA
+    Public Const CMD_READ_FLASH_PAGE As Byte = &HB
 
     Public Const MAIN_CPU_APL_SIZE_MAX As Integer = 480
     Public Const MAIN_CPU_PAGE_SIZE As Integer = 256
 
     Public Const RCV_ACK As Short = 0                '応答:ACKコード
     Public Const RCV_FAIL As Short = 1               '応答:不正コード
+    Public Const CODE_ACK As Byte = &H6
+    Public Const CODE_CR As Byte = &HD
     ''' <summary>
     ''' Holds one of the Sts_ values below. RCV_ACK and RCV_FAIL are separate result codes that
     ''' reuse 0 and 1, the same numbers as Sts_Send and Sts_Wait, so keep the two sets apart.
