@@ -19,21 +19,21 @@ Module modProgressBar
 				Case STYLE_MARQUEE
 					.PrgBar.Style = ProgressBarStyle.Marquee
 			End Select
-			.Refresh()
+			.PrgBar.Refresh()
 		End With
 	End Sub
 	'Message
 	Public Sub PutProgressBarMsg(ByVal strMsg As String)
 		With frmMain
 			.LblPrgMsg.Text = strMsg
-			.Refresh()
+			.LblPrgMsg.Refresh()
 		End With
 	End Sub
 	'Value (0-100)
 	Public Sub SetProgressBarValue(ByVal intValue As Integer)
 		With frmMain
 			.PrgBar.Value = intValue
-			.Refresh()
+			.PrgBar.Refresh()
 		End With
 	End Sub
 End Module
