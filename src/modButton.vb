@@ -182,8 +182,9 @@ Module modButton
             End If
 		End If
 		
-' A runtime error also lands here, reporting whatever TmpErrorNo holds at that point.
+' A runtime error also lands here and is reported as a failed update (102).
 ErrorHandler: 
+		If Err.Number <> 0 Then TmpErrorNo = 102
 		PortClose()
 		ControlVisibleProgressBar(False)
 		ControlVisibleButton(True, True)
