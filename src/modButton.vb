@@ -45,7 +45,7 @@ Module modButton
 		' path and ErrorHandler each show them again.
 		ControlVisibleButton(False, False)
 		ControlVisibleProgressBar(True)
-        ControlBarStyleProgressBar(3)
+        ControlBarStyleProgressBar(STYLE_MARQUEE)
 		PutProgressBarMsg("Now connecting...")
 		If (GetUseComNo(TmpTarget, strTmpComPort)) = True Then
 			strSelectComPort = strTmpComPort
@@ -55,11 +55,11 @@ Module modButton
 			' TargetType is set only after a port answered; every later step is chosen by it.
 			TargetType = TmpTarget
 		Else
-			TmpErrorNo = 100
+			TmpErrorNo = MSG_ERR_CONNECT
 			GoTo ErrorHandler
 		End If
 		
-        ControlBarStyleProgressBar(1)
+        ControlBarStyleProgressBar(STYLE_BLOCKS)
 		
 		If GetDestination(strTmpComPort, Destination) = True Then
 			'Destinationが取れた場合
@@ -70,7 +70,7 @@ Module modButton
 			Else
 				'適応外バージョンの場合
 				strSelectDestination = "Nothing"
-				TmpErrorNo = 101
+				TmpErrorNo = MSG_ERR_DESTINATION
 				GoTo ErrorHandler
 			End If
 		Else
@@ -87,16 +87,16 @@ Module modButton
 					Else
 						'適応外バージョンの場合
 						strSelectDestination = "Nothing"
-						TmpErrorNo = 101
+						TmpErrorNo = MSG_ERR_DESTINATION
 						GoTo ErrorHandler
 					End If
 				Else
 					'Destinationが取れなかった場合
-					TmpErrorNo = 102
+					TmpErrorNo = MSG_ERR_UPDATE
 					GoTo ErrorHandler
 				End If
 			Else
-				TmpErrorNo = 102
+				TmpErrorNo = MSG_ERR_UPDATE
 				GoTo ErrorHandler
 			End If
 		End If
@@ -110,20 +110,20 @@ Module modButton
 		If SubWriteChannelPlan(TargetType, TmpErrorNo, strSelectDestination) = False Then
 			' No GoTo is needed here: the failure branches fall through to ErrorHandler, and only
 			' the success path leaves early with Exit Sub.
-			TmpErrorNo = 102
+			TmpErrorNo = MSG_ERR_UPDATE
 		Else
 			Select Case TargetType
 				' Only these types check the band code against the destination before the main CPU
 				' is written.
 				Case TARGET_CYRAVAN_B01, TARGET_CYRAVAN_P01, TARGET_DWM_01, TARGET_CYRAVAN_B01_E, TARGET_CYRAVAN_P01_E, TARGET_CYRAVAN_B01N, TARGET_DWM_02N, TARGET_DWM_03N, TARGET_CYRAVAN_B03R
 					If Check_BandcodeAndDestination(TargetType) = False Then
-						TmpErrorNo = 102
+						TmpErrorNo = MSG_ERR_UPDATE
 						GoTo ErrorHandler
 					End If
 			End Select
 			
             If SubWriteMainCPU(TargetType, TmpErrorNo) = False Then
-                TmpErrorNo = 102
+                TmpErrorNo = MSG_ERR_UPDATE
 
             Else
                 Select Case TargetType
@@ -131,16 +131,16 @@ Module modButton
                     ' CPU.
                     Case TARGET_CYRAVAN_B01, TARGET_DWR_S01D, TARGET_CYRAVAN_P01, TARGET_CYRAVAN_B01N, TARGET_DWM_02N, TARGET_DWM_03N, TARGET_CYRAVAN_B03R
                         If SubWriteFPGA(TargetType, TmpErrorNo) = False Then
-                            TmpErrorNo = 102
+                            TmpErrorNo = MSG_ERR_UPDATE
                             GoTo ErrorHandler
                         End If
                 End Select
 
                 If SubWriteRmCPU(TargetType, TmpErrorNo) = False Then
-                    TmpErrorNo = 102
+                    TmpErrorNo = MSG_ERR_UPDATE
 
                 ElseIf SubResetMainCPU(TmpErrorNo) = False Then
-                    TmpErrorNo = 102
+                    TmpErrorNo = MSG_ERR_UPDATE
 
                 Else
                     '成功
@@ -182,9 +182,9 @@ Module modButton
             End If
 		End If
 		
-' A runtime error also lands here and is reported as a failed update (102).
+' A runtime error also lands here and is reported as a failed update (MSG_ERR_UPDATE).
 ErrorHandler: 
-		If Err.Number <> 0 Then TmpErrorNo = 102
+		If Err.Number <> 0 Then TmpErrorNo = MSG_ERR_UPDATE
 		PortClose()
 		ControlVisibleProgressBar(False)
 		ControlVisibleButton(True, True)
