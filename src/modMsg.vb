@@ -22,56 +22,56 @@ Module modMsg
         ' Codes 110 to 125 are update-finished notices with the Information icon. Codes 100 to 105
         ' are problems with the Critical icon. Codes 11 and 103 are plain boxes without an icon.
         Select Case intMsg
-            Case 110
+            Case MSG_COMPLETE_CYRAVAN_B01
                 strMsgMain = "Firmware of CYRAVAN-B01 was updated to 1.31." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of CYRAVAN-B01."
                 intStyle = MsgBoxStyle.Information
-            Case 111
+            Case MSG_COMPLETE_DWR_S01D
                 strMsgMain = "Firmware of DWR-S01D was updated to 1.10." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of DWR-S01D."
                 intStyle = MsgBoxStyle.Information
-            Case 112
+            Case MSG_COMPLETE_CYRAVAN_P01
                 strMsgMain = "Firmware of CYRAVAN-P01 was updated to 1.21." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of CYRAVAN-P01."
                 intStyle = MsgBoxStyle.Information
-            Case 113
+            Case MSG_COMPLETE_DWM_01
                 strMsgMain = "Firmware of DWM-01 was updated to 1.11." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of DWM-01."
                 intStyle = MsgBoxStyle.Information
-            Case 114
+            Case MSG_COMPLETE_CYRAVAN_B01_E
                 strMsgMain = "Firmware of CYRAVAN-B01 was updated to 2.22." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of CYRAVAN-B01."
                 intStyle = MsgBoxStyle.Information
-            Case 115
+            Case MSG_COMPLETE_CYRAVAN_P01_E
                 strMsgMain = "Firmware of CYRAVAN-P01 was updated to 2.11." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of CYRAVAN-P01."
                 intStyle = MsgBoxStyle.Information
-            Case 120
+            Case MSG_COMPLETE_CYRAVAN_B01N
                 strMsgMain = "Firmware of CYRAVAN-B01N was updated to 1.01." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of CYRAVAN-B01N."
                 intStyle = MsgBoxStyle.Information
-            Case 121
+            Case MSG_COMPLETE_DWM_02N
                 strMsgMain = "Firmware of DWM-02N was updated to 1.04." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of DWM-02N."
                 intStyle = MsgBoxStyle.Information
-            Case 122
+            Case MSG_COMPLETE_DWR_S02DN
                 strMsgMain = "Firmware of DWR-S02DN was updated to 1.01." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of DWR-S02DN."
                 intStyle = MsgBoxStyle.Information
-            Case 123
+            Case MSG_COMPLETE_DWR_P01DN
                 strMsgMain = "Firmware of DWR-P01DN was updated to 1.02." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of DWR-P01DN."
                 intStyle = MsgBoxStyle.Information
-            Case 124
+            Case MSG_COMPLETE_DWM_03N
                 strMsgMain = "Firmware of DWM-03N was updated to 1.10." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of DWM-03N."
                 intStyle = MsgBoxStyle.Information
-            Case 125
+            Case MSG_COMPLETE_CYRAVAN_B03R
                 strMsgMain = "Firmware of CYRAVAN-B03R was updated to 1.03." & vbCrLf
                 strMsgMain = strMsgMain & "Please confirm a version from a VERSION menu of CYRAVAN-B03R."
                 intStyle = MsgBoxStyle.Information
 
-            Case 11
+            Case MSG_VERSION
                 ' The selector is the constant 14, so only the Case 14 arm runs here and the text
                 ' is always the CYRAVAN-B03R line. Any other selector value with no matching arm would
                 ' leave strMsgMain empty.
@@ -115,7 +115,7 @@ Module modMsg
                 ' OkOnly is 0, so this box shows only an OK button and no icon.
                 intStyle = MsgBoxStyle.OkOnly
 
-            Case 100
+            Case MSG_ERR_CONNECT
                 strMsgMain = "Please identify connection between "
 
                 ' The selector is fixed at 14, so the model name inserted is always CYRAVAN-B03R.
@@ -149,11 +149,11 @@ Module modMsg
                 strMsgMain = strMsgMain & "Or please install USB driver."
                 intStyle = MsgBoxStyle.Critical
 
-            Case 101
+            Case MSG_ERR_DESTINATION
                 strMsgMain = "Unknown destination was detected."
                 intStyle = MsgBoxStyle.Critical
 
-            Case 102
+            Case MSG_ERR_UPDATE
                 strMsgMain = "An error occurred during update. After rebooting "
 
                 ' The selector is fixed at 14, so the sentence always names CYRAVAN-B03R.
@@ -183,7 +183,7 @@ Module modMsg
 
                 intStyle = MsgBoxStyle.Critical
 
-            Case 103
+            Case MSG_VERSION_DETAIL
                 ' The selector is fixed at 14, so the header is always the CYRAVAN-B03R line. Each arm
                 ' ends with a blank line, which separates the header from the details below.
                 Select Case 14
@@ -236,11 +236,11 @@ Module modMsg
 
                 intStyle = MsgBoxStyle.OkOnly
 
-            Case 104
+            Case MSG_ERR_OLD_CYRAVAN_B01
                 strMsgMain = "Connected CYRAVAN-B01 does not support this software."
                 intStyle = MsgBoxStyle.Critical
 
-            Case 105
+            Case MSG_ERR_OLD_CYRAVAN_P01
                 strMsgMain = "Connected CYRAVAN-P01 does not support this software."
                 intStyle = MsgBoxStyle.Critical
 
