@@ -72,10 +72,10 @@ Module modMsg
                 intStyle = MsgBoxStyle.Information
 
             Case MSG_VERSION
-                ' The selector is the constant 14, so only the Case 14 arm runs here and the text
+                ' DEF_TARGET is 14, so only the Case 14 arm runs here and the text
                 ' is always the CYRAVAN-B03R line. Any other selector value with no matching arm would
                 ' leave strMsgMain empty.
-                Select Case 14
+                Select Case DEF_TARGET
                     Case 1
                         strMsgMain = "Version 1.31 Updater" & _
                                                 " for CYRAVAN-B01 Version 1.XX unit." & vbCrLf & vbCrLf
@@ -118,8 +118,8 @@ Module modMsg
             Case MSG_ERR_CONNECT
                 strMsgMain = "Please identify connection between "
 
-                ' The selector is fixed at 14, so the model name inserted is always CYRAVAN-B03R.
-                Select Case 14
+                ' DEF_TARGET is 14, so the model name inserted is always CYRAVAN-B03R.
+                Select Case DEF_TARGET
                     Case 1
                         strMsgMain = strMsgMain & "CYRAVAN-B01"
                     Case 2
@@ -156,8 +156,8 @@ Module modMsg
             Case MSG_ERR_UPDATE
                 strMsgMain = "An error occurred during update. After rebooting "
 
-                ' The selector is fixed at 14, so the sentence always names CYRAVAN-B03R.
-                Select Case 14
+                ' DEF_TARGET is 14, so the sentence always names CYRAVAN-B03R.
+                Select Case DEF_TARGET
                     Case 1
                         strMsgMain = strMsgMain & "CYRAVAN-B01"
                     Case 2
@@ -184,9 +184,9 @@ Module modMsg
                 intStyle = MsgBoxStyle.Critical
 
             Case MSG_VERSION_DETAIL
-                ' The selector is fixed at 14, so the header is always the CYRAVAN-B03R line. Each arm
+                ' DEF_TARGET is 14, so the header is always the CYRAVAN-B03R line. Each arm
                 ' ends with a blank line, which separates the header from the details below.
-                Select Case 14
+                Select Case DEF_TARGET
                     Case 1
                         strMsgMain = "CYRAVAN-B01 Version 1.31/2.22 Updater" & vbCrLf & vbCrLf
 
