@@ -11,13 +11,13 @@ Module modMsg
 
         Dim strMsgMain As String = ""
 
-        ' Any runtime error jumps to L0 and skips the box. The function then returns 0, which no
+        ' Any runtime error jumps to ErrorHandler and skips the box. The function then returns 0, which no
         ' MsgBoxResult value uses (Ok is 1), so callers can tell that nothing was shown.
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
 
         ' The caption is read before the text is built, so every box carries the main form's
         ' current title.
-        strTitle = FrmMain.Text
+        strTitle = frmMain.Text
 
         ' Codes 110 to 125 are update-finished notices with the Information icon. Codes 100 to 105
         ' are problems with the Critical icon. Codes 11 and 103 are plain boxes without an icon.
@@ -249,7 +249,7 @@ Module modMsg
         ' small.
         SubMsg = MsgBox(strMsgMain, intStyle, strTitle)
         Exit Function
-L0:
+ErrorHandler:
     End Function
 
 
